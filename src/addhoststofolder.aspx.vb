@@ -282,7 +282,7 @@ Public Class hosts_addhoststofolder
             Dim filterValues As String() = Session("HostFilter").ToString.Split("¿"c)
 
             HostName.Text = filterValues(0)
-            HostTypes.SelectedValue = filterValues(1)
+            HostTypes.SelectedValue = HostTypes.FindItemByText(filterValues(1)).Value
 
             AdditionalFilters.Items(0).Selected = CBool(filterValues(3))
             AdditionalFilters.Items(1).Selected = CBool(filterValues(4))
