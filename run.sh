@@ -34,7 +34,7 @@ fastcgi-mono-server4 /applications=/:$PWD/src /socket=tcp:127.0.0.1:$((PORT + 1)
 trap "kill $! 2>/dev/null; nginx -c /tmp/hosts-nginx.conf -s stop 2>/dev/null" EXIT
 if [ "$1" = test ]; then
   nginx -c /tmp/hosts-nginx.conf
-  until curl -s -o /dev/null 127.0.0.1:$PORT/signin.ashx; do sleep 1; done
+  until curl -sf -o /dev/null 127.0.0.1:$PORT/signin.ashx; do sleep 1; done
   dotnet test tests
 else
   echo "Open http://127.0.0.1:$PORT/hosts/addhoststofolder.aspx?NavigatedFrom=HostsNavTree&HostID=100"
