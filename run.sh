@@ -5,7 +5,7 @@ set -e
 cd "$(dirname "$0")"
 PORT=${PORT:-8080}
 export PORT
-command -v fastcgi-mono-server4 nginx pg_ctlcluster >/dev/null || {
+which fastcgi-mono-server4 nginx pg_ctlcluster >/dev/null || {
   apt-get update && apt-get install -y --no-install-recommends mono-devel mono-fastcgi-server4 nginx-light postgresql; }
 pg_ctlcluster 15 main start 2>/dev/null || true
 su postgres -c "psql -q -c 'DROP DATABASE IF EXISTS hosts' -c 'DROP ROLE IF EXISTS hosts' \
