@@ -157,12 +157,10 @@ Public Class hosts_addhoststofolder
 
     Public Sub QueryHostTypes()
 
-        Dim hostTypeName As String = ""
         Dim currentIndex As Integer = 0
 
         Dim dt As New DataTable
         Dim item As RadComboBoxItem
-        Dim previousHostType As String = ""
 
         Dim passingHostTypes() As String = {""}
 
@@ -195,11 +193,9 @@ Public Class hosts_addhoststofolder
 
     Public Sub QueryOperatingSystems(ByVal HostTypeID As String)
 
-        Dim url As String = ""
         Dim currentIndex As Integer = 0
         Dim dt As New DataTable
         Dim item As RadComboBoxItem
-        Dim passedString As String = ""
         Dim previousOperatingSystem As String = ""
 
         OperatingSystems.Items.Clear()
@@ -260,8 +256,6 @@ Public Class hosts_addhoststofolder
         If TypeOf e.Item Is GridDataItem Then
 
             Dim GridDataItem As GridDataItem = CType(e.Item, GridDataItem)
-
-            Dim RadMenu1 As RadMenu = CType(GridDataItem.FindControl("RadMenu1"), RadMenu)
 
             Dim Notes As String = GridDataItem.OwnerTableView.DataKeyValues(GridDataItem.ItemIndex)("Notes").ToString
 

@@ -17,10 +17,6 @@ Public Class RadFilter
     Inherits WebControl
 End Class
 
-Public Class RadMenu
-    Inherits WebControl
-End Class
-
 Public Class RadToolTip
     Inherits Label
 End Class
