@@ -149,7 +149,7 @@ Public Class hosts_addhoststofolder
 
             Dim jsScript As String = "HostAdded('" & Session("FolderHostID") & "');"
 
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "CloseWindow", jsScript.ToString(), True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "CloseWindow", jsScript, True)
 
         End If
 
@@ -159,7 +159,7 @@ Public Class hosts_addhoststofolder
 
         Dim currentIndex As Integer = 0
 
-        Dim dt As New DataTable
+        Dim dt As DataTable
         Dim item As RadComboBoxItem
 
         Dim passingHostTypes() As String = {""}
@@ -167,7 +167,7 @@ Public Class hosts_addhoststofolder
         dt = HostType.QueryHostTypes(passingHostTypes)
 
         If dt.Rows.Count = 0 Then
-            HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & System.Reflection.MethodInfo.GetCurrentMethod.Name.ToString
+            HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & System.Reflection.MethodInfo.GetCurrentMethod.Name
             Response.Redirect("/error/recordnotfound.aspx", False)
         Else
             For Each dr As DataRow In dt.Rows
@@ -194,7 +194,7 @@ Public Class hosts_addhoststofolder
     Public Sub QueryOperatingSystems(ByVal HostTypeID As String)
 
         Dim currentIndex As Integer = 0
-        Dim dt As New DataTable
+        Dim dt As DataTable
         Dim item As RadComboBoxItem
         Dim previousOperatingSystem As String = ""
 
@@ -202,7 +202,7 @@ Public Class hosts_addhoststofolder
         dt = Passwordstate.OperatingSystem.QueryOperatingSystems(HostTypeID, "")
 
         If dt.Rows.Count = 0 Then
-            HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & System.Reflection.MethodInfo.GetCurrentMethod.Name.ToString
+            HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & System.Reflection.MethodInfo.GetCurrentMethod.Name
             Response.Redirect("/error/recordnotfound.aspx", False)
         Else
             For Each dr As DataRow In dt.Rows
@@ -247,7 +247,7 @@ Public Class hosts_addhoststofolder
 
         Dim jscript As String = "displayPopupMessage('Grid Settings Successfully Saved.');"
 
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", jscript.ToString(), True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", jscript, True)
 
     End Sub
 
@@ -283,9 +283,9 @@ Public Class hosts_addhoststofolder
             AdditionalFilters.Items(2).Selected = CBool(filterValues(5))
 
             ' need to loop through the OperatingSystem checked items, because it is a comma delimited list
-            If filterValues(2).ToString <> "" Then
+            If filterValues(2) <> "" Then
 
-                Dim ArrayOfOperatingSystems As String() = filterValues(2).ToString.Split(","c)
+                Dim ArrayOfOperatingSystems As String() = filterValues(2).Split(","c)
 
                 For Each item As String In ArrayOfOperatingSystems
                     OperatingSystems.FindItemByText(item).Checked = True
@@ -352,7 +352,7 @@ Public Class hosts_addhoststofolder
         End If
 
         ' Create filter
-        Dim filterString As String = HostName.Text & "¿" & HostTypes.SelectedItem.Text.ToString & "¿" & strOperatingSystems.ToString & "¿" & _
+        Dim filterString As String = HostName.Text & "¿" & HostTypes.SelectedItem.Text & "¿" & strOperatingSystems.ToString & "¿" & _
                                         AdditionalFilters.Items(0).Selected.ToString & "¿" & AdditionalFilters.Items(1).Selected.ToString & "¿" & AdditionalFilters.Items(2).Selected.ToString & "¿" & "False"
 
         Session("HostFilter") = filterString
